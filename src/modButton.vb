@@ -50,7 +50,6 @@ Module modButton
 	Public Sub Btn_Write_Job()
 		
 		Dim intPortErrorCode As Short
-		Dim ErrorMsg As String
 		Dim strComNo As String
 		Dim intDestination(0) As Integer
 		Dim strDestination As String
@@ -59,7 +58,6 @@ Module modButton
 		
 		'エラーコード
 		intPortErrorCode = 0
-		ErrorMsg = ""
 		strComNo = ""
 		strCategory = ""
 		strDestination = ""
